@@ -29,7 +29,7 @@ Public Class wsCrypt4BL
     ''' CertificadoUpdate and TFChkCert encrypt under this key, and the other methods decrypt with
     ''' it, so both sides must keep the same value for stored strings to be readable.
     ''' </summary>
-    Private Const dataPassword As String = "DATA_PASSWORD_PLACEHOLDER"
+    Friend Const dataPassword As String = "DATA_PASSWORD_PLACEHOLDER"
 
     Public Sub New()
         MyBase.New()
@@ -98,9 +98,9 @@ Public Class wsCrypt4BL
             Throw New ApplicationException("Archivo .cer no es valido.", ex)
         End Try
         Try
-            ' Assigning the key to the certificate makes X509Certificate2 compare the two, and a
-            ' key that does not belong to this certificate throws here.
-            certX509.PrivateKey = PKSIO
+            ' The public part of the decoded key is compared with the certificate's public key, and
+            ' a key that does not belong to this certificate throws here.
+            If PKSIO.ToXmlString(False) <> certX509.PublicKey.Key.ToXmlString(False) Then Throw New CryptographicException()
         Catch ex As Exception
             Throw New ApplicationException("La llave publica del certificado no concuerda con el valor especificado.", ex)
         End Try

@@ -201,11 +201,12 @@ Public Class Comprobante
                             _fld.SetValue(oTo, _o, Nothing)
                         Else
                             ' A Decimal such as subTotal has TypeCode.Decimal and is assigned
-                            ' directly. An Emisor object has TypeCode.Object, so a new instance of
+                            ' directly, and an enum value is first converted to the target's enum
+                            ' type. An Emisor object has TypeCode.Object, so a new instance of
                             ' the target property's type is created, attached, and then filled
                             ' recursively.
                             If Not Convert.GetTypeCode(_v) = TypeCode.Object Then
-                                _fld.SetValue(oTo, _v, Nothing)
+                                _fld.SetValue(oTo, If(_t.IsEnum, [Enum].ToObject(_t, _v), _v), Nothing)
                             Else
 
                                 _t2 = Activator.CreateInstance(_t)
