@@ -81,8 +81,8 @@ Public Class Comprobante
 
 
     ''' <summary>
-    ''' Set version to one of the four known values before calling. Any other value leaves v as
-    ''' Nothing, and CopyProps then calls GetType on Nothing.
+    ''' Set version to one of the four known values before calling. Any other value throws an
+    ''' ApplicationException that names it.
     ''' </summary>
     Public Function GetCFDbase() As Object
 
@@ -97,6 +97,8 @@ Public Class Comprobante
                 v = New wsCrypt4.zenlenex.CFDv3.Comprobante
             Case "2.0"
                 v = New wsCrypt4.zenlenex.CFDv2.Comprobante
+            Case Else
+                Throw New ApplicationException("Version de CFD no soportada: " & version)
         End Select
 
         ' Only properties with the same name on both classes are copied. Properties of the target
