@@ -21,24 +21,18 @@ Public Class Comprobante
         Set(ByVal value As String)
             _version = value
 
-            Dim v As Object = Nothing
-
             ' The Select reads the value just stored. For a known version it creates a throwaway
             ' instance of that version's class only to read its default xsiSchemaLocation. Any
             ' other value leaves xsiSchemaLocation unchanged.
             Select Case version
                 Case "3.2"
-                    v = New wsCrypt4.zenlenex.CFDv32.Comprobante
-                    xsiSchemaLocation = DirectCast(v, wsCrypt4.zenlenex.CFDv32.Comprobante).xsiSchemaLocation
+                    xsiSchemaLocation = New wsCrypt4.zenlenex.CFDv32.Comprobante().xsiSchemaLocation
                 Case "2.2"
-                    v = New wsCrypt4.zenlenex.CFDv22.Comprobante
-                    xsiSchemaLocation = DirectCast(v, wsCrypt4.zenlenex.CFDv22.Comprobante).xsiSchemaLocation
+                    xsiSchemaLocation = New wsCrypt4.zenlenex.CFDv22.Comprobante().xsiSchemaLocation
                 Case "3.0"
-                    v = New wsCrypt4.zenlenex.CFDv3.Comprobante
-                    xsiSchemaLocation = DirectCast(v, wsCrypt4.zenlenex.CFDv3.Comprobante).xsiSchemaLocation
+                    xsiSchemaLocation = New wsCrypt4.zenlenex.CFDv3.Comprobante().xsiSchemaLocation
                 Case "2.0"
-                    v = New wsCrypt4.zenlenex.CFDv2.Comprobante
-                    xsiSchemaLocation = DirectCast(v, wsCrypt4.zenlenex.CFDv2.Comprobante).xsiSchemaLocation
+                    xsiSchemaLocation = New wsCrypt4.zenlenex.CFDv2.Comprobante().xsiSchemaLocation
             End Select
         End Set
     End Property
