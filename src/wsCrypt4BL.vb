@@ -184,8 +184,8 @@ Public Class wsCrypt4BL
             i = 0
             For Each strOIDvalue As String In NuevoNombre
                 Dim OIDValues() As String = strOIDvalue.Split(New Char() {"="c})
-                res.Issuer((i)) = OIDValues(0)
-                res.Issuer((i + 1)) = OIDValues(1)
+                res.Issuer(i) = OIDValues(0)
+                res.Issuer(i + 1) = OIDValues(1)
                 i += 2
             Next
             'Checo el nombre
@@ -195,8 +195,8 @@ Public Class wsCrypt4BL
             i = 0
             For Each strOIDvalue As String In NuevoNombre
                 Dim OIDValues() As String = strOIDvalue.Split(New Char() {"="c})
-                res.Subject((i)) = OIDValues(0)
-                res.Subject((i + 1)) = OIDValues(1)
+                res.Subject(i) = OIDValues(0)
+                res.Subject(i + 1) = OIDValues(1)
                 i += 2
             Next
 
@@ -234,7 +234,6 @@ Public Class wsCrypt4BL
 
     Public Function TFCertText(ByVal TimbreFiscalCertB64encrypted As String, ByVal TimbreFiscalCertPasswordB64encrypted As String) As String
 
-        Dim s As String
         'Ahora pasamos a mostrar los datos del certificado
         Dim CertSeparator() As String = New String(0) {Environment.NewLine}
         Dim sArray() As String
@@ -254,15 +253,13 @@ Public Class wsCrypt4BL
                 certSS.AppendChar(c)
             Next
         Catch ex As Exception
-            s = sHT.ToString
-            Return s
+            Return sHT.ToString
         End Try
 
         ' Empty certificate bytes or an empty password also yield an empty string, so callers
         ' treat "" as "nothing to show".
         If certB8.Length = 0 Or certSS.Length = 0 Then
-            s = sHT.ToString
-            Return s
+            Return sHT.ToString
         End If
 
         ' This call sits outside the Try, so a certificate that cannot be opened with the stored
@@ -288,8 +285,7 @@ Public Class wsCrypt4BL
         ' locales.
         sHT.Append("Válido de: " & Format(certX509.NotBefore, "dd/MMM/yyyy") & " a " & _
                    Format(certX509.NotAfter, "dd/MMM/yyyy") & vbNewLine)
-        s = sHT.ToString
-        Return s
+        Return sHT.ToString
 
     End Function
 
