@@ -82,7 +82,7 @@ Public Class wsCrypt4BL
         PKPasswordB64encrypted = ""
         Dim certX509 As X509Certificates.X509Certificate2
         Dim SecurePassword As New Security.SecureString
-        Dim PKSIO As System.Security.Cryptography.RSACryptoServiceProvider
+        Dim PrivateKey As System.Security.Cryptography.RSACryptoServiceProvider
         For Each c As Char In PKPassword
             SecurePassword.AppendChar(c)
         Next
@@ -90,8 +90,8 @@ Public Class wsCrypt4BL
         Dim oBL As New zenlenex.CFD.CFDBL
         ' The key is decoded with the plain password copied into a SecureString; Nothing means the
         ' .key data or the password was rejected.
-        PKSIO = oBL.DecodeEncryptedPrivateKeyInfo(PKFileContent, SecurePassword)
-        If IsNothing(PKSIO) Then Throw New ApplicationException("Archivo .key no es valido ó la constraseña es incorrecta")
+        PrivateKey = oBL.DecodeEncryptedPrivateKeyInfo(PKFileContent, SecurePassword)
+        If IsNothing(PrivateKey) Then Throw New ApplicationException("Archivo .key no es valido ó la constraseña es incorrecta")
         Try
             certX509 = New X509Certificates.X509Certificate2(CertFileContent)
         Catch ex As Exception
@@ -100,7 +100,7 @@ Public Class wsCrypt4BL
         Try
             ' The public part of the decoded key is compared with the certificate's public key, and
             ' a key that does not belong to this certificate throws here.
-            If PKSIO.ToXmlString(False) <> certX509.PublicKey.Key.ToXmlString(False) Then Throw New CryptographicException()
+            If PrivateKey.ToXmlString(False) <> certX509.PublicKey.Key.ToXmlString(False) Then Throw New CryptographicException()
         Catch ex As Exception
             Throw New ApplicationException("La llave publica del certificado no concuerda con el valor especificado.", ex)
         End Try
@@ -167,12 +167,12 @@ Public Class wsCrypt4BL
             For Each c As Char In PKpw64
                 SecurePassword.AppendChar(c)
             Next
-            Dim PKSIO As System.Security.Cryptography.RSACryptoServiceProvider
+            Dim PrivateKey As System.Security.Cryptography.RSACryptoServiceProvider
             Dim oBL As New zenlenex.CFD.CFDBL
-            PKSIO = oBL.DecodeEncryptedPrivateKeyInfo(pkB8, SecurePassword)
+            PrivateKey = oBL.DecodeEncryptedPrivateKeyInfo(pkB8, SecurePassword)
             ' This check comes after the expiry check, so a certificate that is both expired and
             ' has an unreadable key ends with status 3, not 6.
-            If IsNothing(PKSIO) Then res.Status = 3
+            If IsNothing(PrivateKey) Then res.Status = 3
             'checo los datos
             Dim SEPARATOR As String() = New String(0) {Environment.NewLine}
             Dim NuevoNombre() As String

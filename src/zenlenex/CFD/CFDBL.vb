@@ -79,12 +79,12 @@ Public Class CFDBL
         For Each c As Char In Decrypt(wsCrypt4BL.dataPassword, PKPasswordB64encrypted)
             SecurePassword.AppendChar(c)
         Next
-        Dim PKSIO As RSACryptoServiceProvider = DecodeEncryptedPrivateKeyInfo(Convert.FromBase64String(Decrypt(wsCrypt4BL.dataPassword, pkB64encrypted)), SecurePassword)
-        If IsNothing(PKSIO) Then Throw New ApplicationException("Llave privada o contraseña de llave privada no son validos")
+        Dim PrivateKey As RSACryptoServiceProvider = DecodeEncryptedPrivateKeyInfo(Convert.FromBase64String(Decrypt(wsCrypt4BL.dataPassword, pkB64encrypted)), SecurePassword)
+        If IsNothing(PrivateKey) Then Throw New ApplicationException("Llave privada o contraseña de llave privada no son validos")
 
         Dim strXML As String = WriteXML(oCFD.GetCFDbase())
         oCFD.Cadena = CadenaOriginal(strXML)
-        oCFD.sello = Convert.ToBase64String(PKSIO.SignData(Encoding.UTF8.GetBytes(oCFD.Cadena), "SHA1"))
+        oCFD.sello = Convert.ToBase64String(PrivateKey.SignData(Encoding.UTF8.GetBytes(oCFD.Cadena), "SHA1"))
         strXML = WriteXML(oCFD.GetCFDbase())
 
         If XSDpath <> "" Then
