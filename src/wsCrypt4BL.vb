@@ -159,12 +159,12 @@ Public Class wsCrypt4BL
             res.NotAfter = certX509.NotAfter
             If Today.Date > certX509.NotAfter Then res.Status = 6
             'Checando PK
-            Dim PK64, PKpw64 As String
+            Dim PK64, PKPassword As String
             PK64 = zenlenex.CFD.CFDBL.Decrypt(dataPassword, pkB64encrypted)
-            PKpw64 = zenlenex.CFD.CFDBL.Decrypt(dataPassword, PKPasswordB64encrypted)
+            PKPassword = zenlenex.CFD.CFDBL.Decrypt(dataPassword, PKPasswordB64encrypted)
             pkB8 = Convert.FromBase64String(PK64)
             Dim SecurePassword As New Security.SecureString
-            For Each c As Char In PKpw64
+            For Each c As Char In PKPassword
                 SecurePassword.AppendChar(c)
             Next
             Dim PrivateKey As System.Security.Cryptography.RSACryptoServiceProvider
@@ -238,7 +238,7 @@ Public Class wsCrypt4BL
         Dim CertSeparator() As String = New String(0) {Environment.NewLine}
         Dim sArray() As String
         Dim sHT As New StringBuilder
-        Dim CertStringB64, CertPasswordB64 As String
+        Dim CertStringB64, CertPassword As String
         Dim certB8 As Byte()
         Dim certSS As Security.SecureString
         Dim certX509 As X509Certificates.X509Certificate2
@@ -246,10 +246,10 @@ Public Class wsCrypt4BL
         ' string rather than throwing.
         Try
             CertStringB64 = zenlenex.CFD.CFDBL.Decrypt(dataPassword, TimbreFiscalCertB64encrypted)
-            CertPasswordB64 = zenlenex.CFD.CFDBL.Decrypt(dataPassword, TimbreFiscalCertPasswordB64encrypted)
+            CertPassword = zenlenex.CFD.CFDBL.Decrypt(dataPassword, TimbreFiscalCertPasswordB64encrypted)
             certB8 = Convert.FromBase64String(CertStringB64)
             certSS = New Security.SecureString
-            For Each c As Char In CertPasswordB64
+            For Each c As Char In CertPassword
                 certSS.AppendChar(c)
             Next
         Catch ex As Exception
