@@ -164,7 +164,7 @@ Public Class Comprobante
         Dim _t As Type
         Dim _v As Object, _o As Object
         Dim _i, _ii As Integer
-        Dim _t1 As Object, _t2 As Object
+        Dim _item As Object, _child As Object
         _flds = oTo.GetType().GetProperties()
         For Each _fld In _flds
             If _fld.CanWrite = True Then
@@ -189,9 +189,9 @@ Public Class Comprobante
                                 ' recursively. A Nothing element in the source would reach
                                 ' CopyProps as oFrom and fail on GetType.
                                 For _ii = 0 To CType(_v, Array).Length - 1
-                                    _t1 = Activator.CreateInstance(_t.GetElementType())
-                                    _o(_ii) = _t1
-                                    CopyProps(_v.GetValue(_ii), _t1)
+                                    _item = Activator.CreateInstance(_t.GetElementType())
+                                    _o(_ii) = _item
+                                    CopyProps(_v.GetValue(_ii), _item)
                                 Next
                             End If
                             _fld.SetValue(oTo, _o, Nothing)
@@ -205,10 +205,10 @@ Public Class Comprobante
                                 _fld.SetValue(oTo, If(_t.IsEnum, [Enum].ToObject(_t, _v), _v), Nothing)
                             Else
 
-                                _t2 = Activator.CreateInstance(_t)
-                                _fld.SetValue(oTo, _t2, Nothing)
+                                _child = Activator.CreateInstance(_t)
+                                _fld.SetValue(oTo, _child, Nothing)
 
-                                CopyProps(_v, _t2)
+                                CopyProps(_v, _child)
                             End If
                         End If
                     End If
